@@ -19,7 +19,7 @@ Public Class frmEdit
         If Not cFile.StripBadFileChar(txtTask.Text) = txtTask.Tag.ToString Then
 
             'Get new filename
-            fnCheck = Path.Combine(TASKPATH, cFile.StripBadFileChar(txtTask.Text) & "." & cFile.ExtOnly(strFilename))
+            fnCheck = Path.Combine(cFile.PathOnly(strFilename), cFile.StripBadFileChar(txtTask.Text) & "." & cFile.ExtOnly(strFilename))
             ' The old file is erased; the write below creates the renamed file with the old
             ' extension.
             cFile.EraseFile(strFilename)

@@ -141,6 +141,7 @@ Partial Class frmMain
         Me.List1.Margin = New System.Windows.Forms.Padding(2)
         Me.List1.Name = "List1"
         Me.List1.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.List1.SelectionMode = System.Windows.Forms.SelectionMode.MultiExtended
         Me.List1.Size = New System.Drawing.Size(202, 293)
         Me.List1.TabIndex = 1
         Me.ToolTip1.SetToolTip(Me.List1, "Double-click a task to run it. You can select multiple lines and click Run.")

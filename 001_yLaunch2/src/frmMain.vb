@@ -614,9 +614,9 @@ Friend Class frmMain
                     If CurrentFolder.Length < TASKPATH.Length Then CurrentFolder = TASKPATH
                     ScanTasks(CurrentFolder)
                 Else
-                    ' Title was upper-cased in ScanTasks. The combined path still resolves because
-                    ' Windows paths are case-insensitive.
-                    CurrentFolder = Path.Combine(CurrentFolder, lbox.Title)
+                    ' Title was upper-cased in ScanTasks, so the folder's own name is taken from its
+                    ' path; paths are case-sensitive outside Windows.
+                    CurrentFolder = Path.Combine(CurrentFolder, cFile.LastFolder(lbox.FileWithPath))
                     ScanTasks(CurrentFolder)
                 End If
 

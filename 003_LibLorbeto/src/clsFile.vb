@@ -194,10 +194,21 @@ Namespace LibLorbeto
         ''' </summary>
         Public Function RunFile(Filename As String, Optional WorkingFolder As String = "", Optional Parameters As String = "") As Boolean
             Try
+                ' Outside Windows a local path's \ separators become /.
+                If Path.DirectorySeparatorChar = "/"c AndAlso Not Filename.Contains("://") Then
+                    Filename = Filename.Replace("\"c, "/"c)
+                    WorkingFolder = WorkingFolder.Replace("\"c, "/"c)
+                End If
                 Dim Info As New ProcessStartInfo(Filename, Parameters)
                 Info.UseShellExecute = True
                 If WorkingFolder <> "" Then Info.WorkingDirectory = WorkingFolder
-                Process.Start(Info)
+                Try
+                    Process.Start(Info)
+                Catch ex As ComponentModel.Win32Exception When Path.DirectorySeparatorChar = "/"c AndAlso
+                    (Filename.Contains("://") OrElse Directory.Exists(Filename) OrElse File.Exists(Filename))
+                    ' Outside Windows a folder, link or document is handed to the desktop's opener.
+                    Process.Start("xdg-open", """" & Filename & """")
+                End Try
                 Return True
             Catch ex As Exception
                 Globals.cLog.AddAction("Cannot run " & Filename & ": " & ex.Message)

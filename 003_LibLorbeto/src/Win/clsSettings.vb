@@ -9,9 +9,11 @@ Namespace LibLorbetoWin
         Private mvarValues As New SortedDictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
 
         ''' <summary>
-        ''' Reads the settings from the file; a missing file leaves the current values.
+        ''' Reads the settings from the file in place of the current ones; a missing file leaves
+        ''' none.
         ''' </summary>
         Public Sub LoadSettings(Filename As String)
+            mvarValues.Clear()
             If Not File.Exists(Filename) Then Exit Sub
             For Each Line As String In File.ReadAllLines(Filename)
                 Dim Pos As Integer = Line.IndexOf("="c)
