@@ -31,8 +31,43 @@ Namespace LibLorbeto
 
         Protected cCol As New clsItems
 
-        Public Sub Add(Item As T, Optional Key As String = "")
-            cCol.Add(New clsItem With {.Item = Item, .Key = Key})
+        ''' <summary>
+        ''' Adds an item, at the end or before or after another entry, given as its 1-based index,
+        ''' its key or the item itself. Throws when the key is already taken.
+        ''' </summary>
+        Public Sub Add(Item As T, Optional Key As String = "", Optional Before As Object = Nothing, Optional After As Object = Nothing)
+            Dim Entry As New clsItem With {.Item = Item, .Key = Key}
+            If Before IsNot Nothing Then
+                cCol.Insert(Position(Before), Entry)
+            ElseIf After IsNot Nothing Then
+                cCol.Insert(Position(After) + 1, Entry)
+            Else
+                cCol.Add(Entry)
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' The 0-based place of an entry given as its 1-based index, its key or its item.
+        ''' </summary>
+        Private Function Position(Anchor As Object) As Integer
+            If TypeOf Anchor Is Integer Then Return CInt(Anchor) - 1
+            If TypeOf Anchor Is String AndAlso cCol.Contains(CStr(Anchor)) Then Return cCol.IndexOf(cCol(CStr(Anchor)))
+            For i As Integer = 0 To cCol.Count - 1
+                If Equals(cCol(i).Item, Anchor) Then Return i
+            Next
+            Throw New ArgumentException("Entry not found")
+        End Function
+
+        Public Function Contains(Key As String) As Boolean
+            Return Key <> "" AndAlso cCol.Contains(Key)
+        End Function
+
+        Public Function ByKey(Key As String) As T
+            Return cCol(Key).Item
+        End Function
+
+        Public Sub Remove(Index As Integer)
+            cCol.RemoveAt(Index - 1)
         End Sub
 
         Default Public ReadOnly Property Item(Index As Integer) As T

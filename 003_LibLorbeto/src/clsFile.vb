@@ -176,6 +176,30 @@ Namespace LibLorbeto
         End Sub
 
         ''' <summary>
+        ''' Reads the whole file as ANSI text, unless a byte order mark says otherwise.
+        ''' </summary>
+        Public Function ReadAsciiForcedF(Filename As String) As String
+            Return File.ReadAllText(Filename, Encoding.Default)
+        End Function
+
+        ''' <summary>
+        ''' Writes the text as ANSI, creating or overwriting the file; False when it fails.
+        ''' </summary>
+        Public Function WriteAsciiForced(Filename As String, Content As String) As Boolean
+            Try
+                File.WriteAllText(Filename, Content, Encoding.Default)
+                Return True
+            Catch ex As Exception
+                Globals.cLog.AddAction(ex, Reflection.MethodBase.GetCurrentMethod)
+                Return False
+            End Try
+        End Function
+
+        Public Sub CopyFile(Source As String, Destination As String)
+            File.Copy(Source, Destination, True)
+        End Sub
+
+        ''' <summary>
         ''' Writes or, with Append, adds plain text to the file.
         ''' </summary>
         Public Sub WriteTextFile(Filename As String, Content As String, Append As Boolean)

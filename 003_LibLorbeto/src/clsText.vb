@@ -15,6 +15,10 @@ Namespace LibLorbeto
         ''' <summary>
         ''' Collapses every run of spaces to one space.
         ''' </summary>
+        Public Function CRLFToSpaces(Text As String) As String
+            Return Text.Replace(vbCrLf, " ").Replace(vbCr, " ").Replace(vbLf, " ")
+        End Function
+
         Public Function RemoveDblSpaces(Text As String) As String
             Do While Text.Contains("  ")
                 Text = Text.Replace("  ", " ")

@@ -7,6 +7,7 @@ Namespace LibLorbeto.Globals
         Public ReadOnly cFile As New clsFile
         Public ReadOnly cLog As New clsLog
         Public ReadOnly cText As New clsText
+        Public ReadOnly cXML As New XMLClasses.clsXML
     End Module
 End Namespace
 
