@@ -27,6 +27,25 @@ Namespace LibLorbeto
                 If Entry.Key = "" Then Return Nothing
                 Return Entry.Key
             End Function
+
+            Public Function HasKey(Key As String) As Boolean
+                Return Key <> "" AndAlso Contains(Key)
+            End Function
+
+            ''' <summary>
+            ''' The 0-based place of the entry with this key, else of this item, or -1.
+            ''' </summary>
+            Public Function IndexOfAnchor(Anchor As Object) As Integer
+                If TypeOf Anchor Is String AndAlso HasKey(CStr(Anchor)) Then Return IndexOf(Me(CStr(Anchor)))
+                For i As Integer = 0 To Count - 1
+                    If Equals(Me(i).Item, Anchor) Then Return i
+                Next
+                Return -1
+            End Function
+
+            Public Function Items() As IEnumerable(Of T)
+                Return Me.Select(Function(Entry) Entry.Item)
+            End Function
         End Class
 
         Protected cCol As New clsItems
@@ -51,15 +70,13 @@ Namespace LibLorbeto
         ''' </summary>
         Private Function Position(Anchor As Object) As Integer
             If TypeOf Anchor Is Integer Then Return CInt(Anchor) - 1
-            If TypeOf Anchor Is String AndAlso cCol.Contains(CStr(Anchor)) Then Return cCol.IndexOf(cCol(CStr(Anchor)))
-            For i As Integer = 0 To cCol.Count - 1
-                If Equals(cCol(i).Item, Anchor) Then Return i
-            Next
-            Throw New ArgumentException("Entry not found")
+            Dim Place As Integer = cCol.IndexOfAnchor(Anchor)
+            If Place < 0 Then Throw New ArgumentException("Entry not found")
+            Return Place
         End Function
 
         Public Function Contains(Key As String) As Boolean
-            Return Key <> "" AndAlso cCol.Contains(Key)
+            Return cCol.HasKey(Key)
         End Function
 
         Public Function ByKey(Key As String) As T
@@ -99,7 +116,7 @@ Namespace LibLorbeto
         End Sub
 
         Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
-            Return cCol.Select(Function(Entry) Entry.Item).GetEnumerator()
+            Return cCol.Items().GetEnumerator()
         End Function
 
         Private Function GetEnumeratorObject() As IEnumerator Implements IEnumerable.GetEnumerator

@@ -16,7 +16,7 @@ Namespace LibLorbeto
         ''' anchor is not found.
         ''' </summary>
         Public Function Add(Item As T, Optional Key As String = "", Optional Before As Object = Nothing, Optional After As Object = Nothing) As Boolean
-            If Key <> "" AndAlso cCol.Contains(Key) Then Return False
+            If cCol.HasKey(Key) Then Return False
             Dim Entry As New clsCollection(Of T).clsItem With {.Item = Item, .Key = Key}
             If Before Is Nothing AndAlso After Is Nothing Then
                 cCol.Add(Entry)
@@ -30,11 +30,7 @@ Namespace LibLorbeto
 
         Private Function Position(Anchor As Object) As Integer
             If TypeOf Anchor Is Integer Then Return If(CInt(Anchor) < cCol.Count, CInt(Anchor), -1)
-            If TypeOf Anchor Is String Then Return IndexOfKey(CStr(Anchor))
-            For i As Integer = 0 To cCol.Count - 1
-                If Equals(cCol(i).Item, Anchor) Then Return i
-            Next
-            Return -1
+            Return cCol.IndexOfAnchor(Anchor)
         End Function
 
         Public ReadOnly Property Count As Integer
@@ -74,7 +70,7 @@ Namespace LibLorbeto
         End Function
 
         Public Function Contains(Key As String) As Boolean
-            Return Key <> "" AndAlso cCol.Contains(Key)
+            Return cCol.HasKey(Key)
         End Function
 
         Public Function ContainsKey(Key As String) As Boolean
@@ -86,7 +82,7 @@ Namespace LibLorbeto
         ''' </summary>
         Public Function IndexOfKey(Key As String) As Integer
             If Not Contains(Key) Then Return -1
-            Return cCol.IndexOf(cCol(Key))
+            Return cCol.IndexOfAnchor(Key)
         End Function
 
         Public ReadOnly Property FirstIndex As Integer
@@ -110,7 +106,7 @@ Namespace LibLorbeto
         End Sub
 
         Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
-            Return cCol.Select(Function(Entry) Entry.Item).GetEnumerator()
+            Return cCol.Items().GetEnumerator()
         End Function
 
         Private Function GetEnumeratorObject() As IEnumerator Implements IEnumerable.GetEnumerator
