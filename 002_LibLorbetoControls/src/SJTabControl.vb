@@ -30,11 +30,13 @@ Public Class SJTabControl
         Try
 
             If NewCount < mvarTabCount Then
-                'Remove panels
+                'Remove panels, and their buttons and panels from the control
                 Do While colButtons.Count() > NewCount
+                    colButtons(colButtons.Count).Dispose()
                     colButtons.Remove(colButtons.Count)
                 Loop
                 Do While colPanels.Count > NewCount
+                    colPanels(colPanels.Count).Dispose()
                     colPanels.Remove(colPanels.Count)
                 Loop
                 ' Keeps the selection in range, e.g. 5 tabs with tab 4 selected, shrunk to 3,

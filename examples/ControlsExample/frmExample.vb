@@ -26,7 +26,9 @@ Public Class frmExample
             lstRows.Add("key" & i, "Row " & i, (i * 7 Mod 31).ToString())
         Next
         lstRows.Items(0).ImageKey = "star"
+        lstRows.Add("Row without key")
 
+        sbHorizontal.Orientation = Orientation.Horizontal
         sbHorizontal.SetBounds(8, 216, 300, 16)
         sbVertical.SetBounds(316, 8, 16, 224)
         tabPages.SetBounds(340, 8, 292, 224)

@@ -2320,6 +2320,8 @@ Namespace CustomControls
 #End Region
 
         Public Sub MakeTop(RowIndex As Integer)
+            ' The body is drawn from the scrollbar's value, so the scrollbar moves with the top.
+            ScrollV.Value = RowIndex
             CalcTopRowIndex(RowIndex)
             RedrawBody()
         End Sub

@@ -116,7 +116,7 @@ Public Class clsGridRows
 
     Public Function IndexOfItem(R As clsRow) As Integer
         For I As Integer = 0 To MyBase.Count() - 1
-            If cCol.Item(I).Equals(R) Then
+            If cCol.Item(I).Item Is R Then
                 Return I
             End If
         Next I
