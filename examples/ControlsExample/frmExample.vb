@@ -1,7 +1,9 @@
 ''' <summary>
 ''' Hosts each of the library's controls once, with a theme applied: an SJList with a header
 ''' and rows (one with an icon from the example's icon resources), the two scrollbars, an
-''' SJTabControl with three tabs and a RichTextBoxUndo.
+''' SJTabControl with three tabs and a RichTextBoxUndo. The theme box lists the themes in the
+''' user's theme folder (the bundled ones are copied there) and applies the one chosen; Save and
+''' Reset act on the theme in use.
 ''' </summary>
 Public Class frmExample
     Inherits Form
@@ -12,10 +14,14 @@ Public Class frmExample
     Public tabPages As New SJTabControl
     Public txtUndo As New RichTextBoxUndo
     Public Theme As New clsThemeNew
+    Public cmbThemes As New ComboBox
+    Public WithEvents cmdSaveTheme As New Button
+    Public WithEvents cmdResetTheme As New Button
+    Public ThemeFolder As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "ControlsExample", "Themes")
 
     Public Sub New()
         Text = "LibLorbetoControls example"
-        ClientSize = New Size(640, 420)
+        ClientSize = New Size(640, 452)
 
         lstRows.SetBounds(8, 8, 300, 200)
         lstRows.IconResource = New Resources.ResourceManager("ControlsExample.Icons", GetType(frmExample).Assembly)
@@ -33,11 +39,33 @@ Public Class frmExample
         sbVertical.SetBounds(316, 8, 16, 224)
         tabPages.SetBounds(340, 8, 292, 224)
         txtUndo.SetBounds(8, 240, 624, 172)
-        Controls.AddRange({lstRows, sbHorizontal, sbVertical, tabPages, txtUndo})
+        cmbThemes.DropDownStyle = ComboBoxStyle.DropDownList
+        cmbThemes.SetBounds(8, 420, 200, 24)
+        cmdSaveTheme.Text = "Save theme"
+        cmdSaveTheme.SetBounds(216, 420, 100, 26)
+        cmdResetTheme.Text = "Reset theme"
+        cmdResetTheme.SetBounds(324, 420, 100, 26)
+        Controls.AddRange({lstRows, sbHorizontal, sbVertical, tabPages, txtUndo, cmbThemes, cmdSaveTheme, cmdResetTheme})
+        AddHandler cmbThemes.SelectedIndexChanged, AddressOf cmbThemes_SelectedIndexChanged
     End Sub
 
     Private Sub frmExample_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         tabPages.TabCount = 3
+        IO.Directory.CreateDirectory(ThemeFolder)
+        FillThemeCombo(cmbThemes, ThemeFolder)
         Theme.SetTheme(Me)
+    End Sub
+
+    Private Sub cmbThemes_SelectedIndexChanged(sender As Object, e As EventArgs)
+        Theme.LoadTheme(GenerateThemeFile(ThemeFolder, cmbThemes.Text))
+        Theme.SetTheme(Me)
+    End Sub
+
+    Private Sub cmdSaveTheme_Click(sender As Object, e As EventArgs) Handles cmdSaveTheme.Click
+        Theme.SaveTheme(GenerateThemeFile(ThemeFolder, Theme.ThemeName))
+    End Sub
+
+    Private Sub cmdResetTheme_Click(sender As Object, e As EventArgs) Handles cmdResetTheme.Click
+        Theme.Reset(Me)
     End Sub
 End Class
