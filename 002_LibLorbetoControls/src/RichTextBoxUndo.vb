@@ -230,8 +230,9 @@ Public Class RichTextBoxUndo
         Try
 
             ' Undoing an insert removes Text.Length characters at Position; undoing a Backspace or
-            ' Delete puts the removed text back at Position.
+            ' Delete puts the removed text back at Position, replacing nothing.
             Me.SelectionStart = RestorableItem.Position
+            Me.SelectionLength = 0
             Select Case RestorableItem.EditType
                 Case EditType.Inserted
                     Me.SelectionLength = RestorableItem.Text.Length
