@@ -53,6 +53,15 @@ Public Class ExampleTests
             Assert.Equal(3, List.FocusedIndex)
             Assert.Equal(2, Changes)
 
+            ' Shift held on the keyboard (pressed on the display's own X server) extends it.
+            Cursor.Position = Display(List).PointToScreen(New Point(5, RowY(List, 3)))
+            Process.Start("xdotool", "keydown shift").WaitForExit()
+            Application.DoEvents()
+            Raise(List, "SJList_KeyDown", New KeyEventArgs(Keys.Down))
+            Process.Start("xdotool", "keyup shift").WaitForExit()
+            Application.DoEvents()
+            Assert.Equal({"key4", "key5"}, List.SelectedKeys())
+
             Cursor.Position = Display(List).PointToScreen(New Point(5, RowY(List, 1)))
             Raise(List, "PicDisplay_MouseDoubleClick", Mouse(5, RowY(List, 1)), Display(List))
             Assert.Equal(1, DoubleClicked)
