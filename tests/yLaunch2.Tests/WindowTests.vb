@@ -13,6 +13,7 @@ Public Class WindowTests
         Using Main = StartMain()
             ClickTray(Main)
             Assert.True(Main.Visible)
+            Assert.True(Screen.PrimaryScreen.WorkingArea.Contains(Main.Bounds))
             ClickTray(Main)
             Assert.False(Main.Visible)
             Main.ShowMainToolStripMenuItem.PerformClick()

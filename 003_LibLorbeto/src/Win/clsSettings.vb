@@ -60,12 +60,16 @@ Namespace LibLorbetoWin
         End Sub
 
         ''' <summary>
-        ''' Puts the form back where it was stored; with PositionOnly its size is kept. Nothing
-        ''' changes when no place was stored under the key.
+        ''' Puts the form back where it was stored; with PositionOnly its size is kept. When no
+        ''' place was stored under the key, the form is centred on the primary screen.
         ''' </summary>
         Public Sub ReadWindowSettings(Key As String, F As Form, PositionOnly As Boolean)
             With Globals.cSettings
-                If .GetSetting(Key & ".Left", "") = "" Then Exit Sub
+                If .GetSetting(Key & ".Left", "") = "" Then
+                    Dim Area As Rectangle = Screen.PrimaryScreen.WorkingArea
+                    F.Location = New Point(Area.Left + (Area.Width - F.Width) \ 2, Area.Top + (Area.Height - F.Height) \ 2)
+                    Exit Sub
+                End If
                 Dim Place As New Rectangle(CInt(.GetSetting(Key & ".Left", "0")), CInt(.GetSetting(Key & ".Top", "0")),
                                            CInt(.GetSetting(Key & ".Width", F.Width.ToString())), CInt(.GetSetting(Key & ".Height", F.Height.ToString())))
                 If PositionOnly Then
