@@ -27,8 +27,9 @@ Public Class frmEdit
 
         End If
         cFile.WriteUnicodeForced(strFilename, TextBox1.Text)
-        ' Hide leaves this form instance undisposed.
-        Me.Hide()
+        ' Close ends ShowDialog without disposing this form instance; under Mono, only hiding it
+        ' leaves the main form disabled.
+        Me.Close()
     End Sub
 
     Private Sub frmEdit_Load(sender As Object, e As EventArgs) Handles MyBase.Load

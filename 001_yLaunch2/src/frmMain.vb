@@ -60,7 +60,9 @@ Friend Class frmMain
                 fEdit.Edit(SelectedFilename)
                 fEdit.ShowDialog()
                 ScanTasks(CurrentFolder)
-                ' ScanTasks selects row 0, so the row the user had selected is put back.
+                ' ScanTasks selects row 0, so that selection is cleared and the row the user had
+                ' selected is put back.
+                List1.ClearSelected()
                 List1.SelectedIndex = ItemIndex
 
             Else

@@ -102,6 +102,8 @@ Public Class TaskTests
             Assert.Equal("new text", File.ReadAllText(Path.Combine(Tasks, "Sub", "new.txt")))
             Assert.False(File.Exists(Path.Combine(Tasks, "Sub", "old.txt")))
             Assert.Equal({"..", "new"}, Titles(Main))
+            Assert.Equal({"new"}, Main.List1.SelectedItems.Cast(Of yLaunch2.clsEntry).Select(Function(E) E.Title))
+            Assert.True(Main.Enabled)
         End Using
     End Sub
 
