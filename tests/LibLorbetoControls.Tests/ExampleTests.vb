@@ -5,13 +5,6 @@ Imports LibLorbetoControls.CustomControls
 ''' </summary>
 Public Class ExampleTests
 
-    Private Function ShowExample() As ControlsExample.frmExample
-        Dim Example As New ControlsExample.frmExample
-        Example.Show()
-        Application.DoEvents()
-        Return Example
-    End Function
-
     Private Function Display(List As SJList) As PictureBox
         Return AllControls(List).OfType(Of PictureBox).Single()
     End Function

@@ -6,14 +6,6 @@ Imports LibLorbetoControls.ColourNamesBase
 ''' </summary>
 Public Class ThemeTests
 
-    Private Function ShowExample() As ControlsExample.frmExample
-        Dim Example As New ControlsExample.frmExample
-        Example.ThemeFolder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
-        Example.Show()
-        Application.DoEvents()
-        Return Example
-    End Function
-
     <Fact>
     Public Sub SetThemeColoursEachControlByTypeAndResetReturnsTheDefaults()
         Using Example = ShowExample()

@@ -4,6 +4,17 @@
 Friend Module modDrive
 
     ''' <summary>
+    ''' Shows the example program, with a theme folder of its own.
+    ''' </summary>
+    Public Function ShowExample() As ControlsExample.frmExample
+        Dim Example As New ControlsExample.frmExample
+        Example.ThemeFolder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        Example.Show()
+        Application.DoEvents()
+        Return Example
+    End Function
+
+    ''' <summary>
     ''' Calls one of a control's event handlers, as the event it handles would.
     ''' </summary>
     Public Sub Raise(Target As Object, Handler As String, Args As EventArgs, Optional Sender As Object = Nothing)
