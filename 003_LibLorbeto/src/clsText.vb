@@ -13,12 +13,15 @@ Namespace LibLorbeto
         End Function
 
         ''' <summary>
-        ''' Collapses every run of spaces to one space.
+        ''' Turns each line end (CR LF, CR or LF) into a space.
         ''' </summary>
         Public Function CRLFToSpaces(Text As String) As String
             Return Text.Replace(vbCrLf, " ").Replace(vbCr, " ").Replace(vbLf, " ")
         End Function
 
+        ''' <summary>
+        ''' Collapses every run of spaces to one space.
+        ''' </summary>
         Public Function RemoveDblSpaces(Text As String) As String
             Do While Text.Contains("  ")
                 Text = Text.Replace("  ", " ")

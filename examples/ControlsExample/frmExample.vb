@@ -14,7 +14,7 @@ Public Class frmExample
     Public tabPages As New SJTabControl
     Public txtUndo As New RichTextBoxUndo
     Public Theme As New clsThemeNew
-    Public cmbThemes As New ComboBox
+    Public WithEvents cmbThemes As New ComboBox
     Public WithEvents cmdSaveTheme As New Button
     Public WithEvents cmdResetTheme As New Button
     Public ThemeFolder As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "ControlsExample", "Themes")
@@ -46,7 +46,6 @@ Public Class frmExample
         cmdResetTheme.Text = "Reset theme"
         cmdResetTheme.SetBounds(324, 420, 100, 26)
         Controls.AddRange({lstRows, sbHorizontal, sbVertical, tabPages, txtUndo, cmbThemes, cmdSaveTheme, cmdResetTheme})
-        AddHandler cmbThemes.SelectedIndexChanged, AddressOf cmbThemes_SelectedIndexChanged
     End Sub
 
     Private Sub frmExample_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -56,7 +55,7 @@ Public Class frmExample
         Theme.SetTheme(Me)
     End Sub
 
-    Private Sub cmbThemes_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub cmbThemes_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbThemes.SelectedIndexChanged
         Theme.LoadTheme(GenerateThemeFile(ThemeFolder, cmbThemes.Text))
         Theme.SetTheme(Me)
     End Sub
