@@ -409,9 +409,9 @@ Friend Class frmMain
 
         Try
 
-            ' Lines are split on CR LF only. A line is skipped only when it is empty or starts
+            ' Lines are split on CR LF or LF. A line is skipped only when it is empty or starts
             ' with # in the first column, so an indented # line is treated as a command.
-            LineArr = Split(FileContent(Filename), vbCrLf)
+            LineArr = Split(cText.CRLF2LF(FileContent(Filename)), vbLf)
             For i = 0 To LineArr.Length - 1
                 If Not LineArr(i) = "" And Not LineArr(i).StartsWith("#") Then
                     Filepath = ""

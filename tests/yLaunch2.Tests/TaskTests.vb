@@ -40,12 +40,13 @@ Public Class TaskTests
         File.WriteAllText(Path.Combine(Data, "Tasks", "a.txt"), "# """ & Plain & """ comment" & vbCrLf & vbCrLf &
                           """" & Spaced & """ ""file one.txt""" & vbCrLf & Plain & " alpha  beta")
         File.WriteAllText(Path.Combine(Data, "Tasks", "b.txt"), """" & Spaced & """")
+        File.WriteAllText(Path.Combine(Data, "Tasks", "c.txt"), Plain & " gamma" & vbLf & Plain & " delta" & vbLf)
         Using Main = StartMain()
-            SelectTitles(Main, "a", "b")
+            SelectTitles(Main, "a", "b", "c")
             Main.cmdRun.PerformClick()
-            WaitForLines(Log, 3)
+            WaitForLines(Log, 5)
             Threading.Thread.Sleep(300)
-            Assert.Equal({Path.Combine(Data, "bin") & "|2|alpha beta", Path.Combine(Data, "my tools") & "|0|", Path.Combine(Data, "my tools") & "|1|file one.txt"},
+            Assert.Equal({Path.Combine(Data, "bin") & "|1|delta", Path.Combine(Data, "bin") & "|1|gamma", Path.Combine(Data, "bin") & "|2|alpha beta", Path.Combine(Data, "my tools") & "|0|", Path.Combine(Data, "my tools") & "|1|file one.txt"},
                          File.ReadAllLines(Log).OrderBy(Function(L) L, StringComparer.Ordinal))
             Assert.False(Main.Visible)
         End Using
