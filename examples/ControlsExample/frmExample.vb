@@ -3,7 +3,7 @@
 ''' and rows (one with an icon from the example's icon resources), the two scrollbars, an
 ''' SJTabControl with three tabs and a RichTextBoxUndo. The theme box lists the themes in the
 ''' user's theme folder (the bundled ones are copied there) and applies the one chosen; Save and
-''' Reset act on the theme in use.
+''' Reset act on the theme in use. Undo and Redo step through the RichTextBoxUndo's own history.
 ''' </summary>
 Public Class frmExample
     Inherits Form
@@ -17,6 +17,8 @@ Public Class frmExample
     Public WithEvents cmbThemes As New ComboBox
     Public WithEvents cmdSaveTheme As New Button
     Public WithEvents cmdResetTheme As New Button
+    Public WithEvents cmdUndo As New Button
+    Public WithEvents cmdRedo As New Button
     Public ThemeFolder As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "ControlsExample", "Themes")
 
     Public Sub New()
@@ -24,6 +26,9 @@ Public Class frmExample
         ClientSize = New Size(640, 452)
 
         lstRows.SetBounds(8, 8, 300, 200)
+        lstRows.ScrollbarWidth = 12
+        lstRows.ScrollbarHeight = 12
+        lstRows.Scrollbars = SJList.ShowScroll.Both
         lstRows.IconResource = New Resources.ResourceManager("ControlsExample.Icons", GetType(frmExample).Assembly)
         lstRows.AllowMultiSelect = True
         lstRows.AllowUserSorting = True
@@ -32,10 +37,11 @@ Public Class frmExample
             lstRows.Add("key" & i, "Row " & i, (i * 7 Mod 31).ToString())
         Next
         lstRows.Items(0).ImageKey = "star"
-        lstRows.Add("Row without key")
+        lstRows.Add("", "Row without key", "31")
 
         sbHorizontal.Orientation = Orientation.Horizontal
         sbHorizontal.SetBounds(8, 216, 300, 16)
+        sbHorizontal.ScrollbarHeight = 16
         sbVertical.SetBounds(316, 8, 16, 224)
         tabPages.SetBounds(340, 8, 292, 224)
         txtUndo.SetBounds(8, 240, 624, 172)
@@ -45,7 +51,11 @@ Public Class frmExample
         cmdSaveTheme.SetBounds(216, 420, 100, 26)
         cmdResetTheme.Text = "Reset theme"
         cmdResetTheme.SetBounds(324, 420, 100, 26)
-        Controls.AddRange({lstRows, sbHorizontal, sbVertical, tabPages, txtUndo, cmbThemes, cmdSaveTheme, cmdResetTheme})
+        cmdUndo.Text = "Undo"
+        cmdUndo.SetBounds(432, 420, 100, 26)
+        cmdRedo.Text = "Redo"
+        cmdRedo.SetBounds(540, 420, 92, 26)
+        Controls.AddRange({lstRows, sbHorizontal, sbVertical, tabPages, txtUndo, cmbThemes, cmdSaveTheme, cmdResetTheme, cmdUndo, cmdRedo})
     End Sub
 
     Private Sub frmExample_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -66,5 +76,13 @@ Public Class frmExample
 
     Private Sub cmdResetTheme_Click(sender As Object, e As EventArgs) Handles cmdResetTheme.Click
         Theme.Reset(Me)
+    End Sub
+
+    Private Sub cmdUndo_Click(sender As Object, e As EventArgs) Handles cmdUndo.Click
+        txtUndo.Undo()
+    End Sub
+
+    Private Sub cmdRedo_Click(sender As Object, e As EventArgs) Handles cmdRedo.Click
+        txtUndo.Redo()
     End Sub
 End Class

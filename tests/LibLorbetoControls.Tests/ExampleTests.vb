@@ -22,6 +22,16 @@ Public Class ExampleTests
         Raise(List, "PicDisplay_MouseUp", Mouse(5, RowY(List, Index)), Display(List))
     End Sub
 
+    ''' <summary>
+    ''' The rows as the display shows them now.
+    ''' </summary>
+    Private Function Drawn(List As SJList) As Byte()
+        Using Stream As New MemoryStream
+            Display(List).BackgroundImage.Save(Stream, Drawing.Imaging.ImageFormat.Png)
+            Return Stream.ToArray()
+        End Using
+    End Function
+
     Private Function FirstCells(List As SJList) As String()
         Return Enumerable.Range(0, List.RowCount).Select(Function(i) List.Items(i).Cells(0).Text).ToArray()
     End Function
@@ -66,7 +76,6 @@ Public Class ExampleTests
     Public Sub HeaderClickSortsUpThenDownAndTheWheelScrolls()
         Using Example = ShowExample()
             Dim List = Example.lstRows
-            List.DeleteRow(List.RowCount - 1)
             Dim InSize = Enumerable.Range(0, Display(List).Width).Where(Function(X) CInt(List.GetType().GetMethod("ColIndexAt", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(List, {X})) = 1)
             Dim SizeX As Integer = (InSize.First() + InSize.Last()) \ 2
             Raise(List, "PicDisplay_MouseDown", Mouse(SizeX, 3), Display(List))
@@ -77,10 +86,13 @@ Public Class ExampleTests
             Assert.Equal(Sizes.OrderByDescending(Function(S) S), Sizes)
 
             Dim Top As clsRow = List.TopItem()
+            Dim Before = Drawn(List)
             Raise(List, "PicDisplay_MouseWheel", Mouse(5, 30, -120), Display(List))
             Assert.NotSame(Top, List.TopItem())
-            Raise(List, "PicDisplay_MouseWheel", Mouse(5, 30, 120), Display(List))
+            Assert.NotEqual(Before, Drawn(List))
+            Raise(List, "SJList_MouseWheel", Mouse(5, 30, 120))
             Assert.Same(Top, List.TopItem())
+            Assert.Equal(Before, Drawn(List))
         End Using
     End Sub
 

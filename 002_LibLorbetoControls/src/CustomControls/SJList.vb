@@ -3143,6 +3143,7 @@ Namespace CustomControls
             Catch ex As Exception
                 cLog.AddAction(ex, System.Reflection.MethodBase.GetCurrentMethod())
             End Try
+            RedrawBody()
         End Sub
 #End Region
 
