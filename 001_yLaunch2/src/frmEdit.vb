@@ -20,6 +20,11 @@ Public Class frmEdit
 
             'Get new filename
             fnCheck = Path.Combine(cFile.PathOnly(strFilename), cFile.StripBadFileChar(txtTask.Text) & "." & cFile.ExtOnly(strFilename))
+            ' Another task's file is never overwritten; the dialog stays open for another name.
+            If cFile.FileExists(fnCheck) Then
+                MsgBox(fnCheck & " already exists. Cancelled.", MsgBoxStyle.Critical)
+                Exit Sub
+            End If
             ' The old file is erased; the write below creates the renamed file with the old
             ' extension.
             cFile.EraseFile(strFilename)

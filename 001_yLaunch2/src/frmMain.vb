@@ -891,8 +891,14 @@ Friend Class frmMain
                     If cFile.FileExists(NewFilename) Then
                         MsgBox(NewFilename & " already exists. Cancelled.", MsgBoxStyle.Critical)
                     Else
-                        ' The new file is written before the old one is erased.
-                        NewContent = FileContent(OldFilename)
+                        ' The new file is written before the old one is erased, and only when the
+                        ' old one could be read.
+                        Try
+                            NewContent = cFile.ReadUnicodeForcedF(OldFilename)
+                        Catch ex As Exception
+                            MsgBox(OldFilename & " cannot be read. Cancelled.", MsgBoxStyle.Critical)
+                            Exit Sub
+                        End Try
                         cFile.WriteUnicodeForced(NewFilename, NewContent)
                         cFile.EraseFile(OldFilename)
                         ScanTasks(CurrentFolder)

@@ -85,24 +85,31 @@ Public Class TaskTests
         Dim Tasks As String = Path.Combine(NewHome(), "Tasks")
         Directory.CreateDirectory(Path.Combine(Tasks, "Sub"))
         File.WriteAllText(Path.Combine(Tasks, "Sub", "old.txt"), "old text")
+        File.WriteAllText(Path.Combine(Tasks, "Sub", "other.txt"), "other text")
         Using Main = StartMain()
             Dim Seen = Answer(Sub() Main.cmdEdit.PerformClick(), Click("OK"))
             Assert.Contains("Cannot edit this entry. Not a text file.", Seen.Single())
+            Dim Refused As List(Of String) = Nothing
 
             Raise(Main, "List1_DoubleClick")
             SelectTitles(Main, "old")
             Seen = Answer(Sub() Main.ctxEdit.PerformClick(),
                           Sub(F)
                               Dim Edit = CType(F, yLaunch2.frmEdit)
-                              Edit.txtTask.Text = "new"
+                              Edit.txtTask.Text = "other"
                               Edit.TextBox1.Text = "new text"
+                              Refused = Answer(Sub() Edit.cmdSave.PerformClick(), Sub(Open) Return, Click("OK"))
+                              Assert.Equal("other text", File.ReadAllText(Path.Combine(Tasks, "Sub", "other.txt")))
+                              Assert.True(File.Exists(Path.Combine(Tasks, "Sub", "old.txt")))
+                              Edit.txtTask.Text = "new"
                               Edit.cmdSave.PerformClick()
                           End Sub)
             Assert.StartsWith("Edit: ", Seen.Single())
             Assert.Contains("old text", Seen.Single())
+            Assert.Contains("already exists. Cancelled.", Refused(1))
             Assert.Equal("new text", File.ReadAllText(Path.Combine(Tasks, "Sub", "new.txt")))
             Assert.False(File.Exists(Path.Combine(Tasks, "Sub", "old.txt")))
-            Assert.Equal({"..", "new"}, Titles(Main))
+            Assert.Equal({"..", "new", "other"}, Titles(Main))
             Assert.Equal({"new"}, Main.List1.SelectedItems.Cast(Of yLaunch2.clsEntry).Select(Function(E) E.Title))
             Assert.True(Main.Enabled)
         End Using
@@ -117,6 +124,14 @@ Public Class TaskTests
             SelectTitles(Main, "site (Shortcut)")
             Dim Seen = Answer(Sub() Main.ctxRename.PerformClick(), Type("web"), Click("OK"))
             Assert.Contains("already exists. Cancelled.", Seen(1))
+
+            ' A file that cannot be read (here held open by another) is left where it is.
+            Using Held As New FileStream(Path.Combine(Tasks, "site.url"), FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+                SelectTitles(Main, "site (Shortcut)")
+                Seen = Answer(Sub() Main.ctxRename.PerformClick(), Type("page"), Click("OK"))
+            End Using
+            Assert.Contains("cannot be read. Cancelled.", Seen(1))
+            Assert.False(File.Exists(Path.Combine(Tasks, "page.url")))
 
             SelectTitles(Main, "site (Shortcut)")
             Answer(Sub() Main.ctxRename.PerformClick(), Type("page"))
