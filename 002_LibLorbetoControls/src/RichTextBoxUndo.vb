@@ -41,7 +41,7 @@ Public Class RichTextBoxUndo
     Public Const SFF_SELECTION As Int32 = &H8000
     Public Const SFF_PLAINRTF As Int32 = &H4000
 
-    Private Delegate Function EditStreamCallback(ByVal dwCookie As MemoryStream, ByVal pbBuff As Int32, ByVal cb As Int32, <Out()> ByRef pcb As Int32) As Int32
+    Private Delegate Function EditStreamCallback(ByVal dwCookie As MemoryStream, ByVal pbBuff As IntPtr, ByVal cb As Int32, <Out()> ByRef pcb As Int32) As Int32
 
     Private Enum WindowMessages As Integer
         WM_LBUTTONDOWN = &H201
@@ -84,7 +84,7 @@ Public Class RichTextBoxUndo
     End Function
     Private Function EditStreamProc(
      ByVal dwCookie As MemoryStream,
-     ByVal pbBuff As Int32,
+     ByVal pbBuff As IntPtr,
      ByVal cb As Int32,
      <Out()> ByRef pcb As Int32) As Int32
 
@@ -94,7 +94,7 @@ Public Class RichTextBoxUndo
         'Copy the bytes from the control.
 
         Dim buff As Byte() = New Byte(cb - 1) {}
-        Marshal.Copy(New IntPtr(pbBuff), buff, 0, cb)
+        Marshal.Copy(pbBuff, buff, 0, cb)
 
         'Write the Rich Text Box content to what was passed in. (Stream)
 
@@ -279,19 +279,19 @@ Public Class RichTextBoxUndo
                     ' The low 16 bits of wParam carry the virtual-key code.
                     Dim key As Keys = CType(CInt(m.WParam) And 65535, Keys)
                     Select Case key
-                        Case Keys.Up, Keys.Down, Keys.Left, Keys.Right, Keys.PageUp, Keys.PageDown, Keys.Home, Keys.End, Keys.Escape, Keys.ControlKey, Keys.Alt, Keys.F1 To Keys.F12 'Navigate and commit changes
-                            ' Shift with navigation extends a selection, so the typing session
-                            ' stays open.
-                            If Not MyComputer.Keyboard.ShiftKeyDown Then
-                                UpdateLastRestorableItem()
-                            End If
+                        Case Keys.Up, Keys.Down, Keys.Left, Keys.Right, Keys.PageUp, Keys.PageDown, Keys.Home, Keys.End, Keys.Escape, Keys.ControlKey, Keys.ShiftKey, Keys.Alt, Keys.F1 To Keys.F12 'Navigate and commit changes
+                            ' The typing session is closed before the caret moves, also when Shift
+                            ' extends a selection, so text typed over it is recorded anew.
+                            UpdateLastRestorableItem()
                         Case Keys.Enter, Keys.Return 'End the current typing session
                             ' Enter and Space start their own insert, and the characters typed
                             ' after them join that item; its Text is recomputed from the control
-                            ' on commit.
+                            ' on commit. A selection they replace is recorded as deleted first.
+                            If Me.SelectionLength > 0 Then AddRestorableItem(EditType.Deleted, Me.SelectionStart, Me.SelectedText)
                             AddRestorableItem(EditType.Inserted, Me.SelectionStart, vbNewLine)
                             IsTyping = True
                         Case Keys.Space 'A space
+                            If Me.SelectionLength > 0 Then AddRestorableItem(EditType.Deleted, Me.SelectionStart, Me.SelectedText)
                             AddRestorableItem(EditType.Inserted, Me.SelectionStart, Space(1))
                             IsTyping = True
                         Case Keys.Back 'If selection has length it considers this a delete.

@@ -62,6 +62,8 @@ Public Class SJTabControl
 
     Private Sub SJTabControl_Load(sender As Object, e As EventArgs) Handles Me.Load
         Try
+            ' The first tab is registered once, here or by an AddPanel that runs before Load.
+            If colPanels.Count > 0 Then Exit Sub
             ' These tags are the string "0", while AddPanel stores integers; ShowCurrentPanel
             ' reads both through CInt.
             cmdTab.Tag = "0"
@@ -74,6 +76,7 @@ Public Class SJTabControl
     End Sub
     Public Sub AddPanel(Title As String)
         Try
+            If colPanels.Count = 0 Then SJTabControl_Load(Me, EventArgs.Empty)
             Dim newPanel As New Panel
             newPanel.Parent = PanelTabControl
             newPanel.Dock = DockStyle.Fill
@@ -102,6 +105,7 @@ Public Class SJTabControl
 
         ' Every repaint re-applies which panel is visible.
         ShowCurrentPanel()
+        MyBase.OnPaint(e)
 
     End Sub
 

@@ -32,6 +32,16 @@ Public Class ExampleTests
         End Using
     End Function
 
+    ''' <summary>
+    ''' A private field, or the result of a private function without arguments, of a control.
+    ''' </summary>
+    Private Function Member(Target As Object, Name As String) As Integer
+        Dim Flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+        Dim Field = Target.GetType().GetField(Name, Flags)
+        If Field IsNot Nothing Then Return CInt(Field.GetValue(Target))
+        Return CInt(Target.GetType().GetMethod(Name, Flags).Invoke(Target, Nothing))
+    End Function
+
     Private Function FirstCells(List As SJList) As String()
         Return Enumerable.Range(0, List.RowCount).Select(Function(i) List.Items(i).Cells(0).Text).ToArray()
     End Function
@@ -69,6 +79,18 @@ Public Class ExampleTests
             Raise(List, "PicDisplay_MouseDoubleClick", Mouse(5, RowY(List, 1)), Display(List))
             Assert.Equal(1, DoubleClicked)
             Assert.Equal(1, List.FocusedIndex)
+
+            ' A rubber band from the empty area below the rows up to the second row selects the
+            ' rows it covers.
+            For i As Integer = List.RowCount - 1 To 4 Step -1
+                List.DeleteRow(i)
+            Next
+            List.RedrawBody()
+            Dim Below As Integer = RowY(List, 3) + 40
+            Raise(List, "PicDisplay_MouseDown", Mouse(5, Below), Display(List))
+            Raise(List, "PicDisplay_MouseMove", Mouse(5, RowY(List, 1)), Display(List))
+            Raise(List, "PicDisplay_MouseUp", Mouse(5, RowY(List, 1)), Display(List))
+            Assert.Equal({"key2", "key3", "key4"}, List.SelectedKeys())
         End Using
     End Sub
 
@@ -78,11 +100,18 @@ Public Class ExampleTests
             Dim List = Example.lstRows
             Dim InSize = Enumerable.Range(0, Display(List).Width).Where(Function(X) CInt(List.GetType().GetMethod("ColIndexAt", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(List, {X})) = 1)
             Dim SizeX As Integer = (InSize.First() + InSize.Last()) \ 2
+            ' Numbers sort by their value, also with a group separator or a trailing zero.
+            List.Items(1).Cells(1).Text = "1,000"
+            List.Items(2).Cells(1).Text = "7.0"
+            Dim Comparer As New clsRowComparer With {.SortCol = 1}
+            Assert.Equal(0, Comparer.Compare(List.Items(0), List.Items(2)))
+            Assert.Equal(0, Comparer.Compare(List.Items(2), List.Items(0)))
             Raise(List, "PicDisplay_MouseDown", Mouse(SizeX, 3), Display(List))
-            Dim Sizes = Enumerable.Range(0, List.RowCount).Select(Function(i) CInt(List.Items(i).Cells(1).Text)).ToArray()
+            Dim Sizes = Enumerable.Range(0, List.RowCount).Select(Function(i) CDbl(List.Items(i).Cells(1).Text)).ToArray()
             Assert.Equal(Sizes.OrderBy(Function(S) S), Sizes)
+            Assert.Equal("1,000", List.Items(30).Cells(1).Text)
             Raise(List, "PicDisplay_MouseDown", Mouse(SizeX, 3), Display(List))
-            Sizes = Enumerable.Range(0, List.RowCount).Select(Function(i) CInt(List.Items(i).Cells(1).Text)).ToArray()
+            Sizes = Enumerable.Range(0, List.RowCount).Select(Function(i) CDbl(List.Items(i).Cells(1).Text)).ToArray()
             Assert.Equal(Sizes.OrderByDescending(Function(S) S), Sizes)
 
             Dim Top As clsRow = List.TopItem()
@@ -103,6 +132,11 @@ Public Class ExampleTests
             Assert.Equal(31, List.RowCount)
             Assert.Equal("Row 1", List.Items(0).Cells(0).Text)
             Assert.NotNull(List.Items(0).Cells(0).Icon)
+            ' The rows after a removed keyless row are numbered anew.
+            List.Add("", "Second row without key", "32")
+            Dim Last As clsRow = List.Items(31)
+            Assert.True(List.DeleteRow(List.Items(30)))
+            Assert.Equal(30, Last.Index)
             Assert.True(List.DeleteRow(List.Items(30)))
             Assert.True(List.DeleteRow("key2"))
             Assert.True(List.DeleteRow(0))
@@ -162,6 +196,37 @@ Public Class ExampleTests
             Raise(Bar, "CustomScrollbar_MouseMove", Mouse(5, Bar.Height))
             Raise(Bar, "CustomScrollbar_MouseUp", Mouse(5, Bar.Height))
             Assert.Equal(91, Bar.Value)
+
+            ' A press on the lower part of the thumb only grabs it.
+            Bar.Value = 50
+            Press(Bar, 5, Member(Bar, "mvarThumbTop") + Arrow + Member(Bar, "GetThumbHeight") - 3)
+            Assert.Equal(50, Bar.Value)
+
+            ' The wheel scrolls by a page and tells the host.
+            Changes = 0
+            Raise(Bar, "SJScrollbarV_MouseWheel", Mouse(5, 5, 120))
+            Assert.Equal(40, Bar.Value)
+            Assert.Equal(1, Changes)
+
+            ' Arrows, channel and thumb keep to a Minimum above zero.
+            Bar.Minimum = 5
+            Bar.Value = 8
+            Press(Bar, 5, Arrow + 2)
+            Assert.Equal(5, Bar.Value)
+            Bar.Value = 50
+            Dim ThumbTop As Integer = Member(Bar, "mvarThumbTop") + Arrow + 2
+            Cursor.Position = Bar.PointToScreen(New Point(5, ThumbTop))
+            Raise(Bar, "CustomScrollbar_MouseDown", Mouse(5, ThumbTop))
+            Application.DoEvents()
+            Raise(Bar, "CustomScrollbar_MouseMove", Mouse(5, 0))
+            Raise(Bar, "CustomScrollbar_MouseUp", Mouse(5, 0))
+            Assert.Equal(5, Bar.Value)
+
+            ' A key released on the bar reaches the host.
+            Dim Released As Keys = Keys.None
+            AddHandler Bar.KeyUp, Sub(S, E) Released = E.KeyCode
+            Bar.GetType().GetMethod("OnKeyUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Bar, {New KeyEventArgs(Keys.PageDown)})
+            Assert.Equal(Keys.PageDown, Released)
         End Using
     End Sub
 
@@ -184,8 +249,16 @@ Public Class ExampleTests
             Assert.Equal(40, Bar.Value)
             Assert.Equal({ScrollEventType.SmallDecrement, ScrollEventType.SmallIncrement, ScrollEventType.LargeDecrement}, Scrolls.ToArray())
 
+            ' A press on the right part of the thumb only grabs it.
+            Press(Bar, Member(Bar, "mvarThumbLeft") + Arrow + Member(Bar, "GetThumbWidth") - 3, 5)
+            Assert.Equal(40, Bar.Value)
+
             Bar.Value = -5
             Assert.Equal(Bar.Minimum, Bar.Value)
+            Bar.Minimum = 5
+            Bar.Value = 8
+            Press(Bar, Arrow + 2, 5)
+            Assert.Equal(5, Bar.Value)
         End Using
     End Sub
 
@@ -204,6 +277,15 @@ Public Class ExampleTests
             Assert.Equal(2, Buttons().Length)
             Buttons()(1).PerformClick()
             Assert.Equal({1}, Shown())
+
+            ' Tabs added before the control loads follow the first tab.
+            Dim Early As New LibLorbetoControls.SJTabControl With {.TabCount = 3}
+            Example.Controls.Add(Early)
+            Application.DoEvents()
+            Dim EarlyButtons = AllControls(Early).OfType(Of Button).ToArray()
+            Assert.Equal(3, EarlyButtons.Select(Function(B) B.Left).Distinct().Count())
+            EarlyButtons.Last().PerformClick()
+            Assert.Equal(1, AllControls(Early).OfType(Of Panel).Where(Function(P) P.Tag IsNot Nothing AndAlso P.Visible).Count())
         End Using
     End Sub
 End Class

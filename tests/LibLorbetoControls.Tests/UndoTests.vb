@@ -111,6 +111,38 @@ Public Class UndoTests
     End Sub
 
     <Fact>
+    Public Sub SelectionsReplacedBySpaceOrTypedOverAfterShiftAreUndoneInSteps()
+        Using Example As New ControlsExample.frmExample
+            Dim Box = ShowBox(Example)
+            Type(Box, "abcd")
+            Send(Box, &H201, 0)
+            Box.Select(1, 2)
+            Press(Box, Keys.Space, 32)
+            Assert.Equal("a d", Box.Text)
+            Box.Undo()
+            Assert.Equal("ad", Box.Text)
+            Box.Undo()
+            Assert.Equal("abcd", Box.Text)
+
+            ' Shift held on the display's keyboard while the selection is extended leftwards.
+            Box.SelectionStart = 4
+            Process.Start("xdotool", "keydown shift").WaitForExit()
+            Application.DoEvents()
+            Press(Box, Keys.ShiftKey)
+            Send(Box, WM_KEYDOWN, Keys.Left)
+            Box.Select(2, 2)
+            Process.Start("xdotool", "keyup shift").WaitForExit()
+            Application.DoEvents()
+            Type(Box, "x")
+            Assert.Equal("abx", Box.Text)
+            Box.Undo()
+            Assert.Equal("ab", Box.Text)
+            Box.Undo()
+            Assert.Equal("abcd", Box.Text)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub HostItemsAreUndoneAndClearUndoEmptiesBothHistories()
         Using Example As New ControlsExample.frmExample
             Dim Box = ShowBox(Example)

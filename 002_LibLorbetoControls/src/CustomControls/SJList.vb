@@ -761,6 +761,7 @@ Namespace CustomControls
             Try
                 'clear out the collection first
                 mvarHeaderRow.Cells.Clear()
+                ColWidths.Clear()
 
                 Dim TempCell As clsCell
                 For Each Item As String In HeaderRow
@@ -1693,7 +1694,7 @@ Namespace CustomControls
                             G.DrawRectangle(BorderPen, 0, YLoc, GridBitmap.Width - 1, RowHeight() - 1)
                         Else
                             Try
-                                G.DrawRectangle(BorderPen, 0, YLoc, ColWidths(Col).Width, RowHeight() - 1)
+                                G.DrawRectangle(BorderPen, 0, YLoc, ColWidths(0).Width, RowHeight() - 1)
                             Catch ex As Exception
                                 cLog.AddAction(ex, System.Reflection.MethodBase.GetCurrentMethod())
                             End Try
@@ -2127,7 +2128,7 @@ Namespace CustomControls
             ScrollH.Width = PanelMain.Width - ScrollbarWidth
 
             PicDisplay.Location = New Point(0, 0)
-            PicDisplay.Size = New Size(PanelMain.Width - ScrollbarWidth, PanelMain.Height - ScrollbarWidth)
+            PicDisplay.Size = New Size(PanelMain.Width - ScrollbarWidth, PanelMain.Height - ScrollbarHeight)
         End Sub
 
         ''' <summary>
@@ -2613,6 +2614,9 @@ Namespace CustomControls
                             If e.Button = MouseButtons.Left Then
                                 RedrawNoSort()
                             End If
+                        Case MouseTask.HighlightRect
+                            ' The rows the rubber band covered stay selected.
+                            DoingWhat = MouseTask.None
                         Case Else
                             If AllowSelectableRows Then
                                 If Not MyComputer.Keyboard.ShiftKeyDown And Not MyComputer.Keyboard.CtrlKeyDown Then
@@ -3099,9 +3103,11 @@ Namespace CustomControls
                 Dim G As Graphics = Graphics.FromImage(GridBitmap)
                 If SelectedRows.Count > 0 Then
                     For i As Integer = SelectedRows.FirstIndex To SelectedRows.LastIndex
-                        DrawRow(G, i, SelectedRows.Item(i))
+                        ' Each row is drawn on its own view line.
+                        DrawRow(G, SelectedRows.Item(i).Index - TopRowIndex, SelectedRows.Item(i))
                     Next
                 End If
+                G.Dispose()
             Catch ex As Exception
 
             End Try

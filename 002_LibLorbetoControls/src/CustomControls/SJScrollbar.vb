@@ -139,6 +139,10 @@ Namespace CustomControls
         ''' so a change to either colour rebuilds all of them.
         ''' </summary>
         Private Sub UpdateBrushes()
+            mvarChannelBrush.Dispose()
+            mvarFrameBrush.Dispose()
+            mvarFramePen.Dispose()
+            mvarThumbBrush.Dispose()
             mvarChannelBrush = New SolidBrush(ChannelColor)
             mvarFrameBrush = New SolidBrush(modColours.Darken(ChannelColor, 20))
             mvarFramePen = New Pen(modColours.Darken(ChannelColor, 20))
@@ -250,7 +254,7 @@ Namespace CustomControls
         End Property
 
         <Browsable(True), EditorBrowsable(EditorBrowsableState.Always), Category("Layout"),
-         Description("Minimum"), DefaultValue(1)>
+         Description("Minimum"), DefaultValue(0)>
         Public Property Minimum As Integer
             Get
                 Return mvarMinimum
@@ -277,7 +281,7 @@ Namespace CustomControls
 
 
         <Browsable(True), EditorBrowsable(EditorBrowsableState.Always), Category("Layout"),
-         Description("Value"), DefaultValue(1)>
+         Description("Value"), DefaultValue(0)>
         Public Property Value As Integer
             Get
                 Return mvarValue
@@ -331,15 +335,15 @@ Namespace CustomControls
 
         Private Sub SetThumbTop()
 
-            ' The value maps linearly onto the pixels the thumb can travel. Example: Value 45,
-            ' range 91, 220-pixel track, 56-pixel thumb: 45/91*(220-56) = 81.1. CInt gives 81, and
-            ' 80 after the -1.
+            ' The value maps linearly from Minimum onto the pixels the thumb can travel. Example:
+            ' Value 45, range 0..91, 220-pixel track, 56-pixel thumb: 45/91*(220-56) = 81.1. CInt
+            ' gives 81, and 80 after the -1.
             Dim PixelRange As Integer = GetPixelRangeHeight()
             Dim RealRange As Integer = GetRealRange()
             Dim UnitValue As Single = 0
 
-            If RealRange <> 0 Then
-                UnitValue = (mvarValue / RealRange)
+            If RealRange <> Minimum Then
+                UnitValue = ((mvarValue - Minimum) / (RealRange - Minimum))
             Else
                 UnitValue = 0
             End If
@@ -349,8 +353,8 @@ Namespace CustomControls
             ' CInt rounds to the nearest whole number, with halves going to the even neighbour.
             mvarThumbTop = CInt(Movement) - 1
 
-            If mvarThumbTop < Minimum Then
-                mvarThumbTop = Minimum
+            If mvarThumbTop < 0 Then
+                mvarThumbTop = 0
             End If
 
         End Sub
@@ -361,8 +365,8 @@ Namespace CustomControls
             Dim RealRange As Integer = GetRealRange()
             Dim UnitValue As Single = 0
 
-            If RealRange <> 0 Then
-                UnitValue = (mvarValue / RealRange)
+            If RealRange <> Minimum Then
+                UnitValue = ((mvarValue - Minimum) / (RealRange - Minimum))
             Else
                 UnitValue = 0
             End If
@@ -371,8 +375,8 @@ Namespace CustomControls
 
             mvarThumbLeft = CInt(Movement) - 1
 
-            If mvarThumbLeft < Minimum Then
-                mvarThumbLeft = Minimum
+            If mvarThumbLeft < 0 Then
+                mvarThumbLeft = 0
             End If
 
         End Sub
@@ -460,6 +464,7 @@ Namespace CustomControls
                     e.Graphics.DrawImage(DownArrowImage, DownRect)
                     e.Graphics.FillRectangle(tintbrush, DownRect)
                 End If
+                tintbrush.Dispose()
 
             Else
                 e.Graphics.InterpolationMode = InterpolationMode.NearestNeighbor
@@ -487,6 +492,7 @@ Namespace CustomControls
                     e.Graphics.DrawImage(RightArrowImage, RightRect)
                     e.Graphics.FillRectangle(tintbrush, RightRect)
                 End If
+                tintbrush.Dispose()
             End If
 
         End Sub
@@ -539,7 +545,7 @@ Namespace CustomControls
                 Dim RectUpArrow As New Rectangle(New Point(1, 0), New Size(UpArrowImage.Width, UpArrowImage.Height))
                 Dim RectDownArrow As New Rectangle(New Point(1, UpArrowImage.Height + PixelRange), New Size(UpArrowImage.Width, UpArrowImage.Height))
                 Dim RectTopChannel As New Rectangle(New Point(1, UpArrowImage.Height), New Size(UpArrowImage.Width, mvarThumbTop))
-                Dim RectBottomChannel As New Rectangle(New Point(1, mvarThumbTop + GetThumbHeight()), New Size(UpArrowImage.Width, RectDownArrow.Top))
+                Dim RectBottomChannel As New Rectangle(New Point(1, ThumbPos + ThumbHeight), New Size(UpArrowImage.Width, RectDownArrow.Top))
 
                 ' Arrows are tested before the channel areas. Where the rectangles overlap, the
                 ' arrow wins.
@@ -587,7 +593,7 @@ Namespace CustomControls
                 Dim RectUpArrow As New Rectangle(New Point(0, 1), New Size(LeftArrowImage.Width, LeftArrowImage.Height))
                 Dim RectDownArrow As New Rectangle(New Point(LeftArrowImage.Width + PixelRange, 1), New Size(LeftArrowImage.Width, LeftArrowImage.Height))
                 Dim RectTopChannel As New Rectangle(New Point(LeftArrowImage.Width, 1), New Size(mvarThumbLeft, LeftArrowImage.Height))
-                Dim RectBottomChannel As New Rectangle(New Point(mvarThumbLeft + GetThumbWidth(), 1), New Size(RectDownArrow.Left, LeftArrowImage.Height))
+                Dim RectBottomChannel As New Rectangle(New Point(ThumbPos + ThumbWidth, 1), New Size(RectDownArrow.Left, LeftArrowImage.Height))
                 If RectUpArrow.Contains(mpos) Then
                     'Single clicked Left Arrow
                     If Me.PerformChange(ArrowDirection.Left, ScrollEventType.SmallDecrement, SmallChange) Then
@@ -642,11 +648,10 @@ Namespace CustomControls
 
         Private Function PerformChange(Dir As ArrowDirection, ScrollType As ScrollEventType, ScrollAmount As Integer) As Boolean
             Dim prevVal As Integer = mvarValue
-            ' Decrements stop at 0 and increments stop at GetRealRange(). The lower bound here is
-            ' fixed at 0, not Minimum.
+            ' Decrements stop at Minimum and increments stop at GetRealRange().
             If Dir = ArrowDirection.Up Or Dir = ArrowDirection.Left Then
-                If (mvarValue - ScrollAmount) < 0 Then
-                    mvarValue = 0
+                If (mvarValue - ScrollAmount) < Minimum Then
+                    mvarValue = Minimum
                 Else
                     mvarValue -= ScrollAmount
                 End If
@@ -713,10 +718,10 @@ Namespace CustomControls
                             Dim Movement As Single
 
                             ' This is the inverse of SetThumbTop. Example: thumb top 82 of 164
-                            ' pixels with range 91 gives 0.5*91 = 45.5, which the conversion to
+                            ' pixels with range 0..91 gives 0.5*91 = 45.5, which the conversion to
                             ' Integer rounds to 46.
                             UnitValue = (mvarThumbTop / PixelRange)
-                            Movement = UnitValue * RealRange
+                            Movement = Minimum + UnitValue * (RealRange - Minimum)
 
                             ' The field is written directly, bypassing the Value setter's clamp
                             ' and its thumb recalculation, so the thumb stays where it was dragged
@@ -760,7 +765,7 @@ Namespace CustomControls
                             Dim Movement As Single
 
                             UnitValue = (mvarThumbLeft / PixelRange)
-                            Movement = UnitValue * RealRange
+                            Movement = Minimum + UnitValue * (RealRange - Minimum)
 
                             mvarValue = Movement
 
@@ -819,7 +824,7 @@ Namespace CustomControls
             End If
         End Sub
 
-        Private Sub CustomScrollbar_KeyUp(sender As Object, e As KeyEventArgs) Handles MyClass.KeyUp
+        Private Sub CustomScrollbar_KeyUp(sender As Object, e As KeyEventArgs) Handles MyBase.KeyUp
             RaiseEvent KeyUp(sender, e)
         End Sub
 
@@ -889,9 +894,11 @@ Namespace CustomControls
                     ' Bitmaps are rebuilt from the resources only when the size differs, so an
                     ' unchanged size costs nothing per paint.
                     If UpArrowImage.Size <> Sq Then
+                        UpArrowImage.Dispose()
                         UpArrowImage = New Bitmap(My.Resources.uparrow, Sq)
                     End If
                     If DownArrowImage.Size <> Sq Then
+                        DownArrowImage.Dispose()
                         DownArrowImage = New Bitmap(My.Resources.downarrow, Sq)
                     End If
                 End If
@@ -899,9 +906,11 @@ Namespace CustomControls
             If Me.Orientation = Orientation.Horizontal Then
                 If Sq.Height > 0 Then
                     If LeftArrowImage.Size <> Sq Then
+                        LeftArrowImage.Dispose()
                         LeftArrowImage = New Bitmap(My.Resources.leftarrow, Sq)
                     End If
                     If RightArrowImage.Size <> Sq Then
+                        RightArrowImage.Dispose()
                         RightArrowImage = New Bitmap(My.Resources.rightarrow, Sq)
                     End If
                 End If

@@ -121,6 +121,7 @@ Public Class SJScrollbarV
         ' Alpha &HB4 is 180 of 255, so the tint is partly see-through. OnPaint lays it over
         ' everything, so any colour change must rebuild this brush.
         Dim BArgb As Color = Color.FromArgb(&HB4, mvarChannelColor)
+        ThumbBrush.Dispose()
         ThumbBrush = New SolidBrush(BArgb)
 
     End Sub
@@ -278,8 +279,10 @@ Public Class SJScrollbarV
 
         Set(ByVal value As Color)
 
-            ' Unlike SetBarBG, this neither rebuilds the tint brush nor repaints.
+            ' Like SetBarBG, this rebuilds the tint brush and repaints.
             mvarChannelColor = value
+            SetupBrushTint()
+            Me.Invalidate()
 
         End Set
 
@@ -414,10 +417,10 @@ Public Class SJScrollbarV
         Dim ThumbPosition As Single
         Dim ThumbPercent As Single
 
-        If RealRange <> 0 Then
-            ' The ratio is taken from zero rather than from Minimum. For example, value 45 of 91
-            ' over a 144-pixel travel puts the thumb top at about 71.
-            ThumbPercent = CSng(mvarValue) / CSng(RealRange)
+        If RealRange <> Minimum Then
+            ' The ratio is taken from Minimum. For example, value 45 of 0..91 over a 144-pixel
+            ' travel puts the thumb top at about 71.
+            ThumbPercent = CSng(mvarValue - Minimum) / CSng(RealRange - Minimum)
         Else
             ThumbPercent = 0.0
         End If
@@ -510,6 +513,8 @@ Public Class SJScrollbarV
             e.Graphics.FillRectangle(LineBrush, New Rectangle(0, UpArrowImage.Height, 1, Me.Height - DownArrowImage.Height))
             e.Graphics.FillRectangle(LineBrush, New Rectangle(Me.Width - 1, UpArrowImage.Height, 1, Me.Height - DownArrowImage.Height))
             e.Graphics.FillRectangle(ChanBrush, New Rectangle(1, UpArrowImage.Height, Me.Width - 2, Me.Height - (DownArrowImage.Height)))
+            ChanBrush.Dispose()
+            LineBrush.Dispose()
 
 
             DrawThumb(e)
@@ -521,8 +526,8 @@ Public Class SJScrollbarV
             End If
 
             ' The tint is filled last, so it covers the arrows, channel and thumb alike. It spans
-            ' the clip rectangle's size from the origin.
-            e.Graphics.FillRectangle(ThumbBrush, New RectangleF(0, 0, e.ClipRectangle.Width, e.ClipRectangle.Height))
+            ' the clip rectangle.
+            e.Graphics.FillRectangle(ThumbBrush, e.ClipRectangle)
         End If
 
     End Sub
@@ -632,7 +637,7 @@ Public Class SJScrollbarV
             Dim RectUp As New Rectangle(New Point(1, 0), New Size(UpArrowImage.Width, UpArrowImage.Height))
             Dim rectDown As New Rectangle(New Point(1, UpArrowImage.Height + TrackHeight), New Size(UpArrowImage.Width, UpArrowImage.Height))
             Dim rectBefore1 As New Rectangle(New Point(1, UpArrowImage.Height), New Size(UpArrowImage.Width, mvarThumbTop))
-            Dim rectAfter1 As New Rectangle(New Point(1, mvarThumbTop + GetThumbHeight), New Size(UpArrowImage.Width, rectDown.Top))
+            Dim rectAfter1 As New Rectangle(New Point(1, Thumbtop + ThumbHeight), New Size(UpArrowImage.Width, rectDown.Top))
 
 
             ' Auto-repeat starts only when the first step actually moved the value. Clicking at an
@@ -721,9 +726,9 @@ Public Class SJScrollbarV
         Dim PrevValue As Integer = mvarValue
 
         If Dir = System.Windows.Forms.ArrowDirection.Up Then
-            ' Up clamps at 0, not at Minimum. Down clamps at GetRealRange.
-            If mvarValue - ScrollAmount < 0 Then
-                mvarValue = 0
+            ' Up clamps at Minimum. Down clamps at GetRealRange.
+            If mvarValue - ScrollAmount < Minimum Then
+                mvarValue = Minimum
             Else
                 mvarValue -= ScrollAmount
             End If
@@ -799,10 +804,10 @@ Public Class SJScrollbarV
 
                 DebugPrint()
 
-                ' For example, top 72 of a 144-pixel travel with a range of 91 gives 45.5. CInt
+                ' For example, top 72 of a 144-pixel travel with a range of 0..91 gives 45.5. CInt
                 ' rounds that half to the even number, 46.
                 Dim Pct As Single = CSng(mvarThumbTop) / CSng(PixelRange)
-                Dim NewValue As Single = Pct * RealRange
+                Dim NewValue As Single = Minimum + Pct * (RealRange - Minimum)
 
                 ' This writes the field directly, so the Value setter's clamping is bypassed.
                 mvarValue = CInt(NewValue)
@@ -877,7 +882,7 @@ Public Class SJScrollbarV
 
     End Sub
 
-    Private Sub CustomScrollbar_KeyUp(sender As Object, e As KeyEventArgs) Handles Me.KeyUp
+    Private Sub CustomScrollbar_KeyUp(sender As Object, e As KeyEventArgs) Handles MyBase.KeyUp
 
         ' This re-raises the key-up through the class's own KeyUp event.
         RaiseEvent KeyUp(sender, e)
@@ -931,12 +936,13 @@ Public Class SJScrollbarV
         Try
 
 
-            ' Rolling the wheel away from the user lowers the value. The change goes through the
-            ' Value setter, so it is clamped and raises no ValueChanged or Scroll event.
+            ' Rolling the wheel away from the user lowers the value. The change goes through
+            ' PerformChange, so it is clamped and raises ValueChanged and Scroll, as a press on
+            ' the channel does.
             If e.Delta > 0 Then
-                Me.Value -= Me.LargeChange
+                PerformChange(System.Windows.Forms.ArrowDirection.Up, Me.LargeChange)
             Else
-                Me.Value += Me.LargeChange
+                PerformChange(System.Windows.Forms.ArrowDirection.Down, Me.LargeChange)
             End If
 
         Catch ex As Exception

@@ -28,12 +28,13 @@ Public Class clsDragHL
                 ' is lost and it stays on screen.
                 ClearHighlight(C)
                 Highlight = Bounds
-                Dim G As Graphics = C.CreateGraphics()
                 ' Alpha 64 of 255 keeps the fill see-through, so the target's content stays
                 ' readable.
-                G.FillRectangle(New SolidBrush(Color.FromArgb(64, mvarHLFG)), Highlight)
-                G.DrawRectangle(pen, Highlight)
-                G.Dispose()
+                Using G As Graphics = C.CreateGraphics(), HLBrush As New SolidBrush(Color.FromArgb(64, mvarHLFG))
+                    G.FillRectangle(HLBrush, Highlight)
+                    G.DrawRectangle(pen, Highlight)
+                End Using
+                pen.Dispose()
                 ' Lets the queued repaint of the old area run now, during the drag.
                 Application.DoEvents()
             End If

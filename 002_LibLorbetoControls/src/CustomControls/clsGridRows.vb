@@ -132,6 +132,9 @@ Public Class clsGridRows
             K = IndexOfItem(R)
             If K >= 0 Then
                 Me.cCol.RemoveAt(K)
+                If Not Suppressed() Then
+                    RenumberRows()
+                End If
                 Return True
             Else
                 Return False

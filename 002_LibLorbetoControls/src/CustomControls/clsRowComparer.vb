@@ -22,11 +22,11 @@ Public Class clsRowComparer
             ' Example: "9" sorts before "10" as numbers, but after it as text.
             If IsNumeric(C1.Text) And
                IsNumeric(C2.Text) Then
-                If Val(C1.Text) < Val(C2.Text) Then
+                If CDbl(C1.Text) < CDbl(C2.Text) Then
                     If SortOrder = SortOrder.Descending Then Return 1
                     Return -1
                 End If
-                If C1.Text = C2.Text Then Return 0
+                If CDbl(C1.Text) = CDbl(C2.Text) Then Return 0
                 If SortOrder = SortOrder.Descending Then Return -1
                 Return 1
             Else

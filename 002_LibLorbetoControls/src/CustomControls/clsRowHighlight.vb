@@ -6,7 +6,7 @@ Namespace CustomControls
 ''' </summary>
 Public Class clsRowHighlight
 
-    Sub HighlightTarget(e As DragEventArgs, TargetList As SJList, HighlightRect As Rectangle)
+    Sub HighlightTarget(e As DragEventArgs, TargetList As SJList, ByRef HighlightRect As Rectangle)
         ' DragEventArgs gives screen coordinates, but GetItemAt needs client coordinates.
         Dim targetPoint As Point = TargetList.PointToClient(New Point(e.X, e.Y))
         Dim R As clsRow = TargetList.GetItemAt(targetPoint.X, targetPoint.Y)
@@ -18,11 +18,11 @@ Public Class clsRowHighlight
                 End If
 
                 HighlightRect = R.Bounds
-                Dim G As Graphics = TargetList.CreateGraphics()
                 ' The fill is 64 of 255 alpha over the system highlight colour, so the row text
                 ' stays readable.
-                G.FillRectangle(New SolidBrush(Color.FromArgb(64, Color.FromKnownColor(KnownColor.Highlight))), HighlightRect)
-                G.Dispose()
+                Using G As Graphics = TargetList.CreateGraphics(), HLBrush As New SolidBrush(Color.FromArgb(64, Color.FromKnownColor(KnownColor.Highlight)))
+                    G.FillRectangle(HLBrush, HighlightRect)
+                End Using
             End If
         Else
             ' With the pointer off every row, only the old highlight is repainted.
