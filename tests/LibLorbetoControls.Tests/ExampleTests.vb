@@ -222,6 +222,13 @@ Public Class ExampleTests
             Raise(Bar, "CustomScrollbar_MouseUp", Mouse(5, 0))
             Assert.Equal(5, Bar.Value)
 
+            ' The channel colour tints the whole bar.
+            Bar.ChannelColor = Color.Red
+            Using Shot As New Bitmap(Bar.Width, Bar.Height)
+                Bar.DrawToBitmap(Shot, New Rectangle(0, 0, Bar.Width, Bar.Height))
+                Assert.Equal(Color.Red.ToArgb(), Shot.GetPixel(Bar.Width \ 2, Bar.Height - Arrow - 2).ToArgb())
+            End Using
+
             ' A key released on the bar reaches the host.
             Dim Released As Keys = Keys.None
             AddHandler Bar.KeyUp, Sub(S, E) Released = E.KeyCode
