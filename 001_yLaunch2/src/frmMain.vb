@@ -604,12 +604,12 @@ Friend Class frmMain
     End Sub
 
     Private Sub List1_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles List1.DoubleClick
-        Dim lbox As clsEntry
+        Dim Entry As clsEntry
 
-        lbox = CType(List1.SelectedItem, clsEntry)
-        If Not lbox Is Nothing Then
-            If lbox.Filetype = FileType.Folder Then
-                If lbox.Title = ".." Then
+        Entry = CType(List1.SelectedItem, clsEntry)
+        If Not Entry Is Nothing Then
+            If Entry.Filetype = FileType.Folder Then
+                If Entry.Title = ".." Then
                     CurrentFolder = cFile.RemoveLastFolder(CurrentFolder)
                     ' Going up is compared by length so that ".." can never climb above the task
                     ' root; any shorter path snaps back to TASKPATH.
@@ -618,14 +618,14 @@ Friend Class frmMain
                 Else
                     ' Title was upper-cased in ScanTasks, so the folder's own name is taken from its
                     ' path; paths are case-sensitive outside Windows.
-                    CurrentFolder = Path.Combine(CurrentFolder, cFile.LastFolder(lbox.FileWithPath))
+                    CurrentFolder = Path.Combine(CurrentFolder, cFile.LastFolder(Entry.FileWithPath))
                     ScanTasks(CurrentFolder)
                 End If
 
-            ElseIf lbox.Filetype = FileType.Text Then
-                RunCommands(lbox.FileWithPath)
-            ElseIf lbox.Filetype = FileType.Shortcut Then
-                RunShortcut(lbox.FileWithPath)
+            ElseIf Entry.Filetype = FileType.Text Then
+                RunCommands(Entry.FileWithPath)
+            ElseIf Entry.Filetype = FileType.Shortcut Then
+                RunShortcut(Entry.FileWithPath)
             End If
         End If
 
@@ -633,12 +633,12 @@ Friend Class frmMain
 
     Private Sub List1_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles List1.SelectedIndexChanged
         Try
-            Dim lbox As clsEntry
-            lbox = CType(List1.SelectedItem, clsEntry)
-            If Not lbox Is Nothing Then
+            Dim Entry As clsEntry
+            Entry = CType(List1.SelectedItem, clsEntry)
+            If Not Entry Is Nothing Then
                 ' Folder and shortcut rows leave the previous preview text in place.
-                If lbox.Filetype = FileType.Text Then
-                    txtPreview.Text = FileContent(lbox.FileWithPath)
+                If Entry.Filetype = FileType.Text Then
+                    txtPreview.Text = FileContent(Entry.FileWithPath)
                 End If
             End If
         Catch ex As Exception
@@ -843,12 +843,12 @@ Friend Class frmMain
     End Sub
 
     Private Function SelectedFilename() As String
-        Dim lbox As clsEntry
+        Dim Entry As clsEntry
 
-        lbox = CType(List1.SelectedItem, clsEntry)
-        If Not lbox Is Nothing Then
-            If lbox.Filetype = FileType.Text Or lbox.Filetype = FileType.Shortcut Then
-                Return lbox.FileWithPath
+        Entry = CType(List1.SelectedItem, clsEntry)
+        If Not Entry Is Nothing Then
+            If Entry.Filetype = FileType.Text Or Entry.Filetype = FileType.Shortcut Then
+                Return Entry.FileWithPath
             Else
                 Return ""
             End If
@@ -869,7 +869,7 @@ Friend Class frmMain
     End Function
 
     Private Sub ctxRename_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ctxRename.Click
-        Dim lbox As clsEntry
+        Dim Entry As clsEntry
         Dim NewContent As String
         Dim NewName As String
         Dim OldFilename As String
@@ -877,11 +877,11 @@ Friend Class frmMain
 
 
 
-        lbox = CType(List1.SelectedItem, clsEntry)
-        If Not lbox Is Nothing Then
-            If lbox.Filetype = FileType.Text Or lbox.Filetype = FileType.Shortcut Then
-                OldFilename = lbox.FileWithPath
-                Dim BareFilename As String = cFile.FileWithoutExt(lbox.BareFile)
+        Entry = CType(List1.SelectedItem, clsEntry)
+        If Not Entry Is Nothing Then
+            If Entry.Filetype = FileType.Text Or Entry.Filetype = FileType.Shortcut Then
+                OldFilename = Entry.FileWithPath
+                Dim BareFilename As String = cFile.FileWithoutExt(Entry.BareFile)
                 NewName = InputBox("Rename " & BareFilename, "Rename", BareFilename)
                 ' Cancel, an empty name or an unchanged name does nothing. The extension is kept:
                 ' work.txt renamed to home becomes home.txt.
