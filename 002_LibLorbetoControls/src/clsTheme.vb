@@ -30,7 +30,7 @@ Public Module modThemeSubs
     ''' </summary>
     Public Sub FillThemeCombo(cmbThemes As Windows.Forms.ComboBox, ThemeFolder As String)
         cmbThemes.Items.Clear()
-        Dim kol As New clsCollection(Of String)
+        Dim FileList As New clsCollection(Of String)
         Dim fn As String
         Dim src As String
         Dim dst As String
@@ -39,8 +39,8 @@ Public Module modThemeSubs
         src = IO.Path.Combine(Compat.App.Path, "Themes")
 
         Try
-            cFile.FillFiles(src, "*.SJTheme", kol)
-            For Each fn In kol
+            cFile.FillFiles(src, "*.SJTheme", FileList)
+            For Each fn In FileList
                 fn = IO.Path.Combine(src, fn)
 
                 ' No copy when ThemeFolder is the bundled folder itself, is empty, or does not
@@ -60,9 +60,9 @@ Public Module modThemeSubs
             If ThemeFolder.Length > 0 AndAlso cFile.FolderExists(ThemeFolder) Then
                 ' Reuses the collection, so the bundled file names must be cleared before the user
                 ' folder's names are read.
-                kol.Clear()
-                cFile.FillFiles(ThemeFolder, "*.SJTheme", kol)
-                For Each fn In kol
+                FileList.Clear()
+                cFile.FillFiles(ThemeFolder, "*.SJTheme", FileList)
+                For Each fn In FileList
                     ' Shows bare names with no folder or extension. GenerateThemeFile turns one
                     ' back into a full path.
                     cmbThemes.Items.Add(cFile.FileOnly(cFile.FileWithoutExt(fn)))

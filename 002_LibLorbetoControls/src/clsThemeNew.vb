@@ -345,19 +345,19 @@ Public Class clsThemeNew
             ElseIf TypeOf C Is ListViewNF Then
                 SetTheme(CType(C, ListView))
             ElseIf TypeOf C Is Button Then
-                Dim IDC As Button = CType(C, Button)
+                Dim Btn As Button = CType(C, Button)
 
                 ' With a non-system button colour every button goes flat in theme colours.
                 ' With the system colour, buttons without an image return to system style, and
                 ' buttons with an image keep whatever style they already have.
                 If ButtonBG <> SystemColors.ButtonFace Then
-                    IDC.FlatStyle = FlatStyle.Flat
-                    IDC.ForeColor = ButtonFG
-                    IDC.BackColor = ButtonBG
-                ElseIf IDC.Image Is Nothing Then
-                    IDC.FlatStyle = FlatStyle.System
-                    IDC.ForeColor = SystemColors.ControlText
-                    IDC.BackColor = SystemColors.Control
+                    Btn.FlatStyle = FlatStyle.Flat
+                    Btn.ForeColor = ButtonFG
+                    Btn.BackColor = ButtonBG
+                ElseIf Btn.Image Is Nothing Then
+                    Btn.FlatStyle = FlatStyle.System
+                    Btn.ForeColor = SystemColors.ControlText
+                    Btn.BackColor = SystemColors.Control
                 End If
             ElseIf TypeOf C Is CustomControls.SJList Then
                 Dim LV As CustomControls.SJList = CType(C, CustomControls.SJList)

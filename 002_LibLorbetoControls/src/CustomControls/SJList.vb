@@ -1596,12 +1596,12 @@ Namespace CustomControls
                                 ' Consecutive cells that use the same icon reuse the image drawn
                                 ' for the first one.
                                 If CellPainter.IconName <> IconName Then
-                                    Dim _G2 As Graphics = Graphics.FromImage(RowIcon)
+                                    Dim IconGraphics As Graphics = Graphics.FromImage(RowIcon)
                                     ' The icon is stretched to the full RowIcon size. The top
                                     ' offset of half the row padding lines the icon up with the
                                     ' text.
-                                    _G2.DrawImage(CellPainter.Icon, 0, CInt(RowPadding / 2), RowIcon.Width, RowIcon.Height)
-                                    _G2.Dispose()
+                                    IconGraphics.DrawImage(CellPainter.Icon, 0, CInt(RowPadding / 2), RowIcon.Width, RowIcon.Height)
+                                    IconGraphics.Dispose()
                                     IconName = CellPainter.IconName
                                 End If
                                 IconWidth = RowIcon.Width + 2
@@ -1858,25 +1858,25 @@ Namespace CustomControls
                 Dim YLoc = 1.0F
                 Dim XOffset As Integer
                 Dim Col As Integer = 0
-                Dim CellPainters As clsCell
+                Dim CellPainter As clsCell
 
                 For i As Integer = Header.Cells.FirstIndex To Header.Cells.LastIndex
-                    CellPainters = Header.Cells.Item(i)
+                    CellPainter = Header.Cells.Item(i)
 
-                    If CellPainters.Font IsNot Nothing Then
-                        CellFont = CellPainters.Font
+                    If CellPainter.Font IsNot Nothing Then
+                        CellFont = CellPainter.Font
                     Else
                         CellFont = HeaderFont
                     End If
 
-                    If CellPainters.Alignment = CellAlignment.None Then CellPainters.Alignment = Header.DefaultAlignment
+                    If CellPainter.Alignment = CellAlignment.None Then CellPainter.Alignment = Header.DefaultAlignment
 
-                    Text = CellPainters.Text
+                    Text = CellPainter.Text
                     ' HeaderBGBrush is magenta in transparent mode, so this fill replaces the
                     ' ListHeaderBG clear with the key color.
                     G.FillRectangle(HeaderBGBrush, XLoc, YLoc, HeaderBitmap.Width - XLoc, HeaderHeight)
 
-                    XOffset = GetOffset(Col, G.MeasureString(Text, CellFont).Width, CellPainters.Alignment)
+                    XOffset = GetOffset(Col, G.MeasureString(Text, CellFont).Width, CellPainter.Alignment)
                     XLoc += (mvarWidthPadding / 2)
                     G.DrawString(Text, CellFont, mvarHeaderFGBrush, XLoc + XOffset, YLoc + (RowPadding / 2))
                     XLoc += (ColWidths(Col).Width + (mvarWidthPadding / 2))
@@ -1940,16 +1940,16 @@ Namespace CustomControls
 
         Private Sub CreateBackgroundIfNeeded()
             Try
-                Dim ReturnFalse As Boolean = False
+                Dim MustResize As Boolean = False
                 If PicDisplay.BackgroundImage Is Nothing Then
-                    ReturnFalse = True
+                    MustResize = True
                 ElseIf PicDisplay.BackgroundImage.Width <> PicDisplay.ClientSize.Width Then
-                    ReturnFalse = True
+                    MustResize = True
                 ElseIf PicDisplay.BackgroundImage.Height <> PicDisplay.ClientSize.Height Then
-                    ReturnFalse = True
+                    MustResize = True
                 End If
 
-                If ReturnFalse = True Then
+                If MustResize = True Then
                     'the image must be resized
                     If PicDisplay.ClientSize.Width < 1 Or PicDisplay.ClientSize.Height < 1 Then
                         PicDisplay.BackgroundImage = New Bitmap(50, 50)
@@ -2808,7 +2808,7 @@ Namespace CustomControls
             End If
         End Function
 
-        Private Sub CustomScrollbarH1_ValueChanged(sender As Object, e As EventArgs) Handles ScrollH.ValueChanged
+        Private Sub ScrollH_ValueChanged(sender As Object, e As EventArgs) Handles ScrollH.ValueChanged
             'A flood of events is triggered when the mouse is over the scrollbar, so skip while suppressed
             If Suppressed() Then Exit Sub
             PaintGrid()
@@ -2827,7 +2827,7 @@ Namespace CustomControls
             End If
         End Sub
 
-        Private Sub CustomScrollbarH1_Load(sender As Object, e As EventArgs) Handles ScrollH.Load
+        Private Sub ScrollH_Load(sender As Object, e As EventArgs) Handles ScrollH.Load
 
         End Sub
 

@@ -462,9 +462,7 @@ Public Class SJScrollbarV
 
             ' The Try returns 0 when DownArrowImage is Nothing, because reading its Height throws.
             ' For example, a height of 249 with two 28-pixel arrows gives 249 - 56 + 1 = 194.
-            Dim Height1 As Integer = CInt(Me.Height - (UpArrowImage.Height + DownArrowImage.Height)) + 1
-
-            Return Height1
+            Return Me.Height - (UpArrowImage.Height + DownArrowImage.Height) + 1
 
         Catch ex As Exception
 
@@ -784,23 +782,23 @@ Public Class SJScrollbarV
         Dim PixelRange As Integer = GetPixelRangeHeight()
         If mvarThumbDown = True AndAlso RealRange > 0 AndAlso PixelRange > 0 Then
 
-            Dim Thumbbottom As Integer
+            Dim NewPos As Integer
 
             ' The new thumb top is the cursor minus the up arrow and the grab offset, clamped to
             ' 0..PixelRange.
-            Thumbbottom = y - (UpArrowImage.Height + ClickPointY)
+            NewPos = y - (UpArrowImage.Height + ClickPointY)
 
-            If Thumbbottom < 0 Then
-                Thumbbottom = 0
-            ElseIf Thumbbottom > PixelRange Then
-                Thumbbottom = PixelRange
+            If NewPos < 0 Then
+                NewPos = 0
+            ElseIf NewPos > PixelRange Then
+                NewPos = PixelRange
             Else
-                Thumbbottom = y - (UpArrowImage.Height + ClickPointY)
+                NewPos = y - (UpArrowImage.Height + ClickPointY)
             End If
 
-            If Thumbbottom <> mvarThumbTop Then
+            If NewPos <> mvarThumbTop Then
 
-                mvarThumbTop = Thumbbottom
+                mvarThumbTop = NewPos
 
                 DebugPrint()
 
