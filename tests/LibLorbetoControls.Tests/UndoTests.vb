@@ -5,7 +5,7 @@ Imports LibLorbetoControls
 ''' </summary>
 Public Class UndoTests
 
-    Private Const WM_KEYDOWN As Integer = &H100, WM_KEYUP As Integer = &H101, WM_CHAR As Integer = &H102
+    Private Const WM_KEYDOWN As Integer = &H100, WM_KEYUP As Integer = &H101, WM_CHAR As Integer = &H102, WM_LBUTTONDOWN As Integer = &H201
 
     Private Sub Send(Box As RichTextBoxUndo, Msg As Integer, WParam As Integer)
         Dim Args() As Object = {Message.Create(Box.Handle, Msg, New IntPtr(WParam), IntPtr.Zero)}
@@ -91,11 +91,11 @@ Public Class UndoTests
         Using Example As New ControlsExample.frmExample
             Dim Box = ShowBox(Example)
             Type(Box, "abcd")
-            Send(Box, &H201, 0)
+            Send(Box, WM_LBUTTONDOWN, 0)
             Box.SelectionStart = 0
             Type(Box, "X")
             ' The selection is made with the mouse: a press ends the typed word.
-            Send(Box, &H201, 0)
+            Send(Box, WM_LBUTTONDOWN, 0)
             Box.Select(2, 2)
             Type(Box, "YZ")
             Assert.Equal("XaYZd", Box.Text)
@@ -115,7 +115,7 @@ Public Class UndoTests
         Using Example As New ControlsExample.frmExample
             Dim Box = ShowBox(Example)
             Type(Box, "abcd")
-            Send(Box, &H201, 0)
+            Send(Box, WM_LBUTTONDOWN, 0)
             Box.Select(1, 2)
             Press(Box, Keys.Space, 32)
             Assert.Equal("a d", Box.Text)

@@ -1,7 +1,7 @@
 Imports LibLorbetoWin.Globals
 
 ''' <summary>
-''' The helper library's rules that yLaunch2's jobs rest on.
+''' The helper library's rules that yLaunch2 relies on.
 ''' </summary>
 Public Class HelperTests
 

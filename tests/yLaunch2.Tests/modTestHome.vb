@@ -31,7 +31,7 @@ Friend Module modTestHome
 End Module
 
 ''' <summary>
-''' Drives the modal windows (message boxes, input boxes, frmEdit) that a job opens.
+''' Drives the modal windows (message boxes, input boxes, frmEdit) that a menu item or button opens.
 ''' </summary>
 Friend Module modModal
 
