@@ -156,28 +156,28 @@ Namespace CustomControls
             If mvarMaximum = 0 Then
                 Return 0
             End If
-            Dim PixelRange As Integer = GetTrackHeight()
+            Dim TrackLength As Integer = GetTrackHeight()
             ' Example: LargeChange 10, Maximum 100, a 220-pixel track and Width 12 give 10/100*220
             ' + 12 = 34. The floor then raises that to 56.
-            Dim drawheight As Integer = CInt(LargeChange / mvarMaximum * PixelRange) + Me.Width
-            If drawheight > PixelRange Then drawheight = PixelRange
-            If drawheight < MinThumbHeight Then
-                drawheight = MinThumbHeight
+            Dim ThumbHeight As Integer = CInt(LargeChange / mvarMaximum * TrackLength) + Me.Width
+            If ThumbHeight > TrackLength Then ThumbHeight = TrackLength
+            If ThumbHeight < MinThumbHeight Then
+                ThumbHeight = MinThumbHeight
             End If
-            Return drawheight
+            Return ThumbHeight
         End Function
 
         Private Function GetThumbWidth() As Integer
             If mvarMaximum = 0 Then
                 Return 0
             End If
-            Dim PixelRange As Integer = GetTrackWidth()
-            Dim drawWidth As Integer = CInt(LargeChange / mvarMaximum * PixelRange) - 1
-            If drawWidth > PixelRange Then drawWidth = PixelRange
-            If drawWidth < MinThumbWidth Then
-                drawWidth = MinThumbWidth
+            Dim TrackLength As Integer = GetTrackWidth()
+            Dim ThumbWidth As Integer = CInt(LargeChange / mvarMaximum * TrackLength) - 1
+            If ThumbWidth > TrackLength Then ThumbWidth = TrackLength
+            If ThumbWidth < MinThumbWidth Then
+                ThumbWidth = MinThumbWidth
             End If
-            Return drawWidth
+            Return ThumbWidth
         End Function
 
 

@@ -92,10 +92,10 @@ Public Class clsGridRows
     End Sub
 
     Public Overloads Function Remove(Key As String) As Boolean
-        Dim clsI As clsCollection(Of clsRow).clsItem
+        Dim Entry As clsCollection(Of clsRow).clsItem
         If cCol.Contains(Key) Then
-            clsI = cCol.Item(Key)
-            cCol.Remove(clsI)
+            Entry = cCol.Item(Key)
+            cCol.Remove(Entry)
             If Not Suppressed() Then
                 RenumberRows()
             End If
@@ -124,7 +124,7 @@ Public Class clsGridRows
     End Function
 
     Public Overloads Function Remove(R As clsRow) As Boolean
-        Dim clsI As clsCollection(Of clsRow).clsItem
+        Dim Entry As clsCollection(Of clsRow).clsItem
         Dim K As Integer
 
         ' A row with no key cannot be found by key lookup, so it is located by scanning positions.
@@ -141,8 +141,8 @@ Public Class clsGridRows
             End If
         End If
         If cCol.Contains(R.Key) Then
-            clsI = cCol.Item(R.Key)
-            cCol.Remove(clsI)
+            Entry = cCol.Item(R.Key)
+            cCol.Remove(Entry)
             If Not Suppressed() Then
                 RenumberRows()
             End If
