@@ -59,6 +59,9 @@ Friend Class frmMain
                 ' The Text check above ensures a file path here, not "".
                 fEdit.Edit(SelectedFilename)
                 fEdit.ShowDialog()
+                ' A dialog that Close has ended is not disposed by ShowDialog; left to the finalizer it
+                ' would detach from its owner after the owner is gone.
+                fEdit.Dispose()
                 ScanTasks(CurrentFolder)
                 ' ScanTasks selects row 0, so that selection is cleared and the row the user had
                 ' selected is put back.

@@ -90,12 +90,14 @@ Public Class TaskTests
             Dim Seen = Answer(Sub() Main.cmdEdit.PerformClick(), Click("OK"))
             Assert.Contains("Cannot edit this entry. Not a text file.", Seen.Single())
             Dim Refused As List(Of String) = Nothing
+            Dim Editor As yLaunch2.frmEdit = Nothing
 
             Raise(Main, "List1_DoubleClick")
             SelectTitles(Main, "old")
             Seen = Answer(Sub() Main.ctxEdit.PerformClick(),
                           Sub(F)
                               Dim Edit = CType(F, yLaunch2.frmEdit)
+                              Editor = Edit
                               Edit.txtTask.Text = "other"
                               Edit.TextBox1.Text = "new text"
                               Refused = Answer(Sub() Edit.cmdSave.PerformClick(), Sub(Open) Return, Click("OK"))
@@ -105,6 +107,7 @@ Public Class TaskTests
                               Edit.cmdSave.PerformClick()
                           End Sub)
             Assert.StartsWith("Edit: ", Seen.Single())
+            Assert.True(Editor.IsDisposed)
             Assert.Contains("old text", Seen.Single())
             Assert.Contains("already exists. Cancelled.", Refused(1))
             Assert.Equal("new text", File.ReadAllText(Path.Combine(Tasks, "Sub", "new.txt")))
